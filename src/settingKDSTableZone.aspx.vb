@@ -39,6 +39,7 @@ Partial Public Class Preferences_settingKDSTableZone
                     DisplayKDSTableZoneSetting()
                 End If
             Catch ex As Exception
+                dvErrorMsg.InnerHtml = ex.ToString()
             End Try
         Else
             dvAccessDenied.InnerText = "Access Denied."
@@ -60,8 +61,9 @@ Partial Public Class Preferences_settingKDSTableZone
 
         If Session("LangID") Is Nothing Then Session("LangID") = 1
         langColumnName = "lang" & Session("LangID").ToString
+        strLangColumnName = langColumnName
 
-        dtLangData = GetLanguageDataTable(phyPath, fileName, groupID, 1)
+        dtLangData = GetLanguageDataTable(phyPath, fileName, groupID, Session("LangID"))
 
     End Sub
     Private Sub LoadShopIntoCombo()

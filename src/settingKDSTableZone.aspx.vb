@@ -226,15 +226,15 @@ Partial Public Class Preferences_settingKDSTableZone
         Dim dtt As Date
         Dim tran As MySqlTransaction
         Dim i, j, k, preProductLevelID As Integer
-        Dim ss, v() As String, Value As String
+        Dim strGroupProductLevelID, v() As String, Value As String
         Dim ProductLevelID_ZoneIDs() As String
         Dim FromKDSID() As String
         Dim ToKDSID() As String
         Dim fromKDSIDValue As Integer
         Dim toKDSIDValue As Integer
-        Dim _sb As StringBuilder
+        Dim sb As StringBuilder
         Dim isMaxRow As Boolean
-        Dim sKDSIDByTableZones() As Integer
+        Dim zoneIDs() As Integer
 
         dvUpdateText.InnerText = ""
         dvErrorMsg.InnerHtml = ""
@@ -260,49 +260,49 @@ Partial Public Class Preferences_settingKDSTableZone
         End If
         ToKDSID = Split(Value, ",")
 
-        ss = ""
+        strGroupProductLevelID = ""
         preProductLevelID = -1
 
-        ReDim sKDSIDByTableZones(-1)
+        ReDim zoneIDs(-1)
         For i = 0 To ProductLevelID_ZoneIDs.Length - 1
             v = Split(ProductLevelID_ZoneIDs(i), ":")
 
             If IsNumeric(v(0)) Then
                 If preProductLevelID <> CInt(v(0)) Then
                     preProductLevelID = v(0)
-                    ss = ss & preProductLevelID & ", "
+                    strGroupProductLevelID = strGroupProductLevelID & preProductLevelID & ", "
                 End If
 
             End If
 
-            ReDim Preserve sKDSIDByTableZones(i)
+            ReDim Preserve zoneIDs(i)
             If v.Length > 1 AndAlso IsNumeric(v(1)) Then
-                sKDSIDByTableZones(i) = v(1)
+                zoneIDs(i) = v(1)
 
             Else
-                sKDSIDByTableZones(i) = -1
+                zoneIDs(i) = -1
 
             End If
 
         Next
 
-        _sb = New StringBuilder
+        sb = New StringBuilder
         tran = objCnn.BeginTransaction(IsolationLevel.Serializable)
 
         Try
 
-            If ss <> "" Then
-                ss = Mid(ss, 1, Len(ss) - 2)
+            If strGroupProductLevelID <> "" Then
+                strGroupProductLevelID = Mid(strGroupProductLevelID, 1, Len(strGroupProductLevelID) - 2)
             Else
-                ss = "-1"
+                strGroupProductLevelID = "-1"
             End If
-            DeleteKDSIDByTableZoneFromGroupOfShop(dbUtil, objCnn, tran, ss)
+            DeleteKDSIDByTableZoneFromGroupOfShop(dbUtil, objCnn, tran, strGroupProductLevelID)
 
             j = 0
-            For k = 0 To sKDSIDByTableZones.Length
+            For k = 0 To zoneIDs.Length
                 If k = 0 Then
                     isMaxRow = False
-                ElseIf k = sKDSIDByTableZones.Length Then
+                ElseIf k = zoneIDs.Length Then
                     isMaxRow = True
                 ElseIf j > 300 Then
                     isMaxRow = True
@@ -311,18 +311,18 @@ Partial Public Class Preferences_settingKDSTableZone
                 End If
                 If isMaxRow = True Then
 
-                    Value = _sb.ToString
+                    Value = sb.ToString
                     If Value <> "" Then
                         Value = Mid(Value, 1, Len(Value) - 2)
 
                         InsertKDSIDByTableZone(dbUtil, objCnn, tran, Value)
                     End If
 
-                    _sb = New StringBuilder
+                    sb = New StringBuilder
                     j = 0
 
                 End If
-                If k = sKDSIDByTableZones.Length Then Exit For
+                If k = zoneIDs.Length Then Exit For
 
 
                 If FromKDSID.Length > k Then
@@ -346,7 +346,7 @@ Partial Public Class Preferences_settingKDSTableZone
                 End If
 
                 If fromKDSIDValue <> -99 And toKDSIDValue <> -99 Then
-                    _sb.Append(StringForAddKDSIDByTableZone(sKDSIDByTableZones(k), fromKDSIDValue, toKDSIDValue) & ", ")
+                    sb.Append(StringForAddKDSIDByTableZone(zoneIDs(k), fromKDSIDValue, toKDSIDValue) & ", ")
                     j = j + 1
                 End If
 
